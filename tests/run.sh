@@ -1,0 +1,11 @@
+#!/bin/bash
+# Builds both programs, their stand-ins and the tests, and runs the tests under Xvfb against the
+# test databases camtest and saptest on the project's MariaDB server.
+set -e
+cd "$(dirname "$0")/.."
+bash db/start.sh camtest saptest
+dotnet build tests/CamSapTests -nologo -v q
+export MONO_IOMAP=all SystemDrive=C: SystemRoot='C:\Windows' WinDir='C:\Windows' LC_ALL=C.UTF-8
+out=tests/CamSapTests/bin/Debug/net48
+xvfb-run -a -s "-screen 0 1280x1024x24" mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tools/nunit3-console.exe" \
+  "$out/CamSapTests.dll" --noheader --work="$out" "$@"
