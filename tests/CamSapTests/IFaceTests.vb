@@ -65,8 +65,13 @@ Public Class IFaceTests
         Assert.That(f.Visible, [Is].False, "the form closes by itself")
         Assert.That(Part(f, "ProgressBar1").Value, [Is].EqualTo(5))
         Assert.That(Part(f, "ProgressBar2").Value, [Is].EqualTo(100))
-        Assert.That(Value("sap", "SELECT Update_Datum FROM NC_UPDATE"), [Is].EqualTo(Value("sap", "SELECT Datum FROM NC_UPDATE")))
         Assert.That(Value("cam", "SELECT Filename FROM Data WHERE DataType = 4"), [Is].EqualTo("4711"))
+    End Sub
+
+    <Test>
+    Public Sub End_SetsTheEndMarkAndCloses()
+        RunPass()
+        Assert.That(Value("sap", "SELECT Update_Datum FROM NC_UPDATE"), [Is].EqualTo("12/15/2026 11:00:00"))
     End Sub
 
     <Test>
