@@ -28,7 +28,7 @@ Partial Class Form1
         Dim DockableControlPane2 As Infragistics.Win.UltraWinDock.DockableControlPane = New Infragistics.Win.UltraWinDock.DockableControlPane(New System.Guid("27196ea8-8e66-4132-9eb7-62155a355a15"), New System.Guid("bfc6f09d-e93a-4e05-850d-94bca56befc5"), -1, New System.Guid("29b8edd1-d540-428a-b9a4-c383f32228ee"), 1)
         Dim DockableControlPane3 As Infragistics.Win.UltraWinDock.DockableControlPane = New Infragistics.Win.UltraWinDock.DockableControlPane(New System.Guid("d49aee72-692f-413a-a0b9-a78ea3b7740b"), New System.Guid("00000000-0000-0000-0000-000000000000"), -1, New System.Guid("29b8edd1-d540-428a-b9a4-c383f32228ee"), -1)
         Dim UltraDockManager_ControlPanes_Appearance2_DockAreaPane2 As Infragistics.Win.UltraWinDock.DockAreaPane = New Infragistics.Win.UltraWinDock.DockAreaPane(Infragistics.Win.UltraWinDock.DockedLocation.Floating, New System.Guid("bfc6f09d-e93a-4e05-850d-94bca56befc5"))
-        Dim resources As System.Resources.ComponentResourceManager = New System.Resources.ComponentResourceManager(GetType(Form1))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form1))
         Me.UltraGrid1 = New Infragistics.Win.UltraWinGrid.UltraGrid
         Me.UltraGrid2 = New Infragistics.Win.UltraWinGrid.UltraGrid
         Me.UltraGrid3 = New Infragistics.Win.UltraWinGrid.UltraGrid
