@@ -223,7 +223,8 @@ Namespace System.Data.OracleClient
         End Sub
 
         ' A DATE keeps whole seconds, so a row written now still matches when it is changed later.
-        Private Sub RowUpdating(ByVal sender As Object, ByVal e As MySqlRowUpdatingEventArgs)
+        ' A command builder sets the values in a handler of its own, so this one runs after it.
+        Friend Sub RowUpdating(ByVal sender As Object, ByVal e As MySqlRowUpdatingEventArgs)
             For Each p As MySqlParameter In e.Command.Parameters
                 If TypeOf p.Value Is DateTime Then p.Value = OracleParameter.WholeSeconds(CDate(p.Value))
             Next
@@ -282,6 +283,8 @@ Namespace System.Data.OracleClient
 
         Public Sub New(ByVal adapter As OracleDataAdapter)
             _inner = New MySqlCommandBuilder(adapter.Inner)
+            RemoveHandler adapter.Inner.RowUpdating, AddressOf adapter.RowUpdating
+            AddHandler adapter.Inner.RowUpdating, AddressOf adapter.RowUpdating
         End Sub
 
         Public Function GetInsertCommand() As OracleCommand
