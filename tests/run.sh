@@ -7,5 +7,8 @@ bash db/start.sh camtest saptest
 dotnet build tests/CamSapTests -nologo -v q
 export MONO_IOMAP=all SystemDrive=C: SystemRoot='C:\Windows' WinDir='C:\Windows' LC_ALL=C.UTF-8
 out=tests/CamSapTests/bin/Debug/net48
-xvfb-run -a -s "-screen 0 1280x1024x24" mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tools/nunit3-console.exe" \
+# The window's layout files and settings go to a folder of the test run, not the user's.
+export XDG_DATA_HOME="$PWD/$out/data"
+# A message box nobody answers would wait for ever.
+timeout 1800 xvfb-run -a -s "-screen 0 1280x1024x24" mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tools/nunit3-console.exe" \
   "$out/CamSapTests.dll" --noheader --work="$out" "$@"
