@@ -155,7 +155,8 @@ Public Class SimulationTests
         Start()
         Sql("sap", "INSERT INTO NC_HLB VALUES ('4712', '1.4301', '1250x2500x2', 'Edelstahl')")
         Order("A1", "FREI", "FREI", "FREI/FREI", "FREI/EIGP")
-        Key("F5")
+        Dim tool As ToolStripItem = _form.Controls.OfType(Of ToolStrip)().SelectMany(Function(t) t.Items.Cast(Of ToolStripItem)).First(Function(i) i.Text = "Daten laden F5")
+        Click(tool.Owner, tool.Bounds)
         Assert.That(Column(Table(2), "MATNR"), [Is].EqualTo("4711,4712"))
         Assert.That(Table(4).Rows.Find("A1").GetChildRows("FK_KOPO").Length, [Is].EqualTo(2))
         Assert.That(Grid(1).DisplayLayout.ValueLists("MATNR").ValueListItems, [Is].EqualTo({"4711", "4712"}))
@@ -299,9 +300,13 @@ Public Class SimulationTests
     End Sub
 
     Private Sub ClickRowSelector(ByVal v As DataGridView, ByVal rowIndex As Integer)
-        Dim r As Rectangle = v.GetCellDisplayRectangle(-1, rowIndex, False)
-        Dim p As Point = v.PointToScreen(New Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2))
+        Click(v, v.GetCellDisplayRectangle(-1, rowIndex, False))
+    End Sub
+
+    ' A mouse click in the middle of a part of a control.
+    Private Sub Click(ByVal c As Control, ByVal r As Rectangle)
+        Dim p As Point = c.PointToScreen(New Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2))
         Process.Start("xdotool", "mousemove " & p.X & " " & p.Y & " click 1").WaitForExit()
-        Pump(500)
+        Pump(700)
     End Sub
 End Class
