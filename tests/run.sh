@@ -10,5 +10,5 @@ out=tests/CamSapTests/bin/Debug/net48
 # The window's layout files and settings go to a folder of the test run, not the user's.
 export XDG_DATA_HOME="$PWD/$out/data"
 # A message box nobody answers would wait for ever.
-timeout 1800 xvfb-run -a -s "-screen 0 1280x1024x24" mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tools/nunit3-console.exe" \
+timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tools/nunit3-console.exe" \
   "$out/CamSapTests.dll" --noheader --work="$out" "$@"
