@@ -223,8 +223,10 @@ Namespace System.Data.OracleClient
         End Sub
 
         ' A DATE keeps whole seconds, so a row written now still matches when it is changed later.
-        ' A command builder sets the values in a handler of its own, so this one runs after it.
+        ' A command builder sets the values in a handler of its own, so this one runs after it; a
+        ' row with no changed value is left without a command, and skipped.
         Friend Sub RowUpdating(ByVal sender As Object, ByVal e As MySqlRowUpdatingEventArgs)
+            If e.Command Is Nothing Then Return
             For Each p As MySqlParameter In e.Command.Parameters
                 If TypeOf p.Value Is DateTime Then p.Value = OracleParameter.WholeSeconds(CDate(p.Value))
             Next

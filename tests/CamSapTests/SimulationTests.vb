@@ -63,9 +63,9 @@ Public Class SimulationTests
     End Sub
 
     ' Answers the next message box whose title matches, from another thread; True when one came.
-    Private Function AnswerBox(ByVal pattern As String) As Threading.Tasks.Task(Of Boolean)
+    Private Function AnswerBox(ByVal pattern As String, Optional ByVal seconds As Integer = 20) As Threading.Tasks.Task(Of Boolean)
         Return Threading.Tasks.Task.Run(Function()
-                                            Dim box As String = WaitForWindow(pattern, 20)
+                                            Dim box As String = WaitForWindow(pattern, seconds)
                                             If box <> "" Then PressKey(box, "Return")
                                             Return box <> ""
                                         End Function)
@@ -256,6 +256,21 @@ Public Class SimulationTests
         Key("F5")
         Key("F8")
         Assert.That(Value("sap", "SELECT CONCAT(COUNT(*), ' ', MAX(Update_Datum)) FROM NC_UPDATE"), [Is].EqualTo("1 2026-12-14 09:00:00"), "filled table: Update_Datum carried over")
+    End Sub
+
+    <Test>
+    Public Sub DataSave_AfterDataStatus_SkipsTheRowsThatStayAsTheyWere()
+        WriteConfig("CamSapSimulation", "002_CamSapSimulation", "ProcessAfterSaveData", Path.Combine(WorkDir, "none.exe"))
+        Order("E1", "FREI", "EIGP", "FREI/EIGP", "TRÜC/EIGP")
+        Order("E2", "RÜCK", "EIGP")
+        Start()
+        Key("F7")
+        Dim box As Threading.Tasks.Task(Of Boolean) = AnswerBox("DataSave", 5)
+        Key("F8")
+        Assert.That(box.Result, [Is].False, "no error box")
+        Assert.That(Value("sap", "SELECT GROUP_CONCAT(AUFNR, ' ', ISTAT ORDER BY AUFNR) FROM NC_KO"), [Is].EqualTo("E1 FREI,E2 FREI"))
+        Assert.That(Value("sap", "SELECT GROUP_CONCAT(ISTAT ORDER BY VORNR) FROM NC_PO"), [Is].EqualTo("FREI,FREI"))
+        Assert.That(Value("sap", "SELECT COUNT(Datum) FROM NC_UPDATE"), [Is].EqualTo("1"))
     End Sub
 
     <Test>
