@@ -37,13 +37,14 @@ Namespace Infragistics.Win.UltraWinGrid
         End Sub
 
         ' A DataTable: band 0 shows it, and each band's first child relation gives the next band.
-        ' Column widths are kept when a new table is set.
+        ' Column widths are kept when a new table is set, and the focus, if a band grid had it.
         Public Property DataSource As Object
             Get
                 Return _DataSource
             End Get
             Set(ByVal value As Object)
                 Dim Widths As Dictionary(Of String, Integer) = DisplayLayout.GetWidths()
+                Dim HadFocus As Boolean = ContainsFocus
                 For Each Band As UltraGridBand In DisplayLayout.BandList
                     Band.Detach()
                 Next
@@ -68,6 +69,7 @@ Namespace Infragistics.Win.UltraWinGrid
                 Loop
                 DisplayLayout.SetWidths(Widths)
                 PerformLayout()
+                If HadFocus AndAlso DisplayLayout.BandList.Count > 0 Then DisplayLayout.BandList(0).View.Focus()
             End Set
         End Property
 
@@ -137,6 +139,11 @@ Namespace Infragistics.Win.UltraWinGrid
             OnMouseDown(New MouseEventArgs(e.Button, e.Clicks, e.X + View.Left, e.Y + View.Top, e.Delta))
         End Sub
 
+        ' Offers a key to the window's key preview (through the containers above the grid).
+        Friend Function PreviewKey(ByRef m As Message) As Boolean
+            Return ProcessKeyPreview(m)
+        End Function
+
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
             SuspendLayout()
         End Sub
@@ -162,6 +169,20 @@ Namespace Infragistics.Win.UltraWinGrid
             End If
             RaiseEvent MouseDownDone(Me, e)
         End Sub
+
+        ' A key pressed in a cell editor reaches the window's key preview first, as in the grid's own
+        ' editor (a DataGridView keeps it from the window while a cell is edited).
+        Protected Overrides Function ProcessKeyPreview(ByRef m As Message) As Boolean
+            If (m.Msg = &H100 OrElse m.Msg = &H104) AndAlso IsCurrentCellInEditMode AndAlso DirectCast(Parent, UltraGrid).PreviewKey(m) Then Return True
+            Return MyBase.ProcessKeyPreview(m)
+        End Function
+
+        ' Escape ends the edit and leaves the keyboard with the grid (Mono's editor takes it away with it).
+        Protected Overrides Function ProcessDataGridViewKey(ByVal e As KeyEventArgs) As Boolean
+            Dim Done As Boolean = MyBase.ProcessDataGridViewKey(e)
+            If e.KeyCode = Keys.Escape AndAlso Not Focused Then Focus()
+            Return Done
+        End Function
     End Class
 
     Public Class UltraGridLayout

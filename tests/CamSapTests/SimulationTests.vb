@@ -314,14 +314,29 @@ Public Class SimulationTests
         Assert.That(Table(2).Rows.Count, [Is].EqualTo(1))
     End Sub
 
+    <Test>
+    Public Sub Shortcuts_WorkAfterAReload_AndWhileACellIsEdited()
+        WriteConfig("CamSapSimulation", "002_CamSapSimulation", "ProcessAfterSaveData", Path.Combine(WorkDir, "none.exe"))
+        Drawings("T1")
+        Start()
+        Click(View(2), View(2).GetCellDisplayRectangle(1, 0, False))
+        Key("F5")
+        Key("F3")
+        Assert.That(Column(Table(1), "DIS"), [Is].EqualTo("T1"), "F3 after F5")
+        Click(View(2), View(2).GetCellDisplayRectangle(1, 0, False), 2)
+        Key("s 3 5 5")
+        Key("F8")
+        Assert.That(Value("sap", "SELECT MATKL FROM NC_HLB"), [Is].EqualTo("s355"), "F8 while editing")
+    End Sub
+
     Private Sub ClickRowSelector(ByVal v As DataGridView, ByVal rowIndex As Integer)
         Click(v, v.GetCellDisplayRectangle(-1, rowIndex, False))
     End Sub
 
     ' A mouse click in the middle of a part of a control.
-    Private Sub Click(ByVal c As Control, ByVal r As Rectangle)
+    Private Sub Click(ByVal c As Control, ByVal r As Rectangle, Optional ByVal clicks As Integer = 1)
         Dim p As Point = c.PointToScreen(New Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2))
-        Process.Start("xdotool", "mousemove " & p.X & " " & p.Y & " click 1").WaitForExit()
+        Process.Start("xdotool", "mousemove " & p.X & " " & p.Y & " click --repeat " & clicks & " 1").WaitForExit()
         Pump(700)
     End Sub
 End Class
