@@ -296,7 +296,7 @@ Public Class frmMain
         Loop
         objOracleDataReader.Close()
         objOracleCommand.Dispose()
-        Return True
+        Return SapUpdateStart
     End Function
     '------------------------------------------------------------------------------------------------------------------------------------------------------
     Private Function SapUpdateEnd() As Boolean
@@ -1805,6 +1805,7 @@ Public Class frmMain
                         If Not hstXml.ContainsKey(strKey) Then hstXml.Add(strKey, strVal)
                 End Select
             Loop
+            objXml.Close()
             Return hstXml
         Catch ex As Exception
             Throw ex

@@ -69,9 +69,16 @@ Public Class IFaceTests
     End Sub
 
     <Test>
-    Public Sub End_SetsTheEndMarkAndCloses()
+    Public Sub End_SetsTheEndMarkAndCloses_AndTheNextStartRunsNoPassUntilANewDate()
         RunPass()
-        Assert.That(Value("sap", "SELECT Update_Datum FROM NC_UPDATE"), [Is].EqualTo("12/15/2026 11:00:00"))
+        Assert.That(Value("sap", "SELECT Update_Datum FROM NC_UPDATE"), [Is].EqualTo("12/15/2026 12:00:00"))
+        Hlb("4712")
+        Using p As Process = StartPass()
+            Assert.That(p.WaitForExit(60000), "closed by itself")
+        End Using
+        Assert.That(Value("cam", "SELECT COUNT(*) FROM Data WHERE Filename = '4712'"), [Is].EqualTo("0"), "done already")
+        RunPass()
+        Assert.That(Value("cam", "SELECT COUNT(*) FROM Data WHERE Filename = '4712'"), [Is].EqualTo("1"), "new date")
     End Sub
 
     <Test>

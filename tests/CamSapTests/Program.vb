@@ -10,8 +10,12 @@ Public Module Program
         Return Process.Start(psi)
     End Function
 
-    ''' <summary>Runs CamSapIFace's pass and waits until it has closed by itself.</summary>
+    ''' <summary>
+    ''' Asks for a pass with a new date in NC_UPDATE, as the ERP does when it saves, runs CamSapIFace
+    ''' and waits until it has closed by itself.
+    ''' </summary>
     Public Sub RunPass()
+        Sql("sap", "UPDATE NC_UPDATE SET Datum = Datum + INTERVAL 1 HOUR")
         Using p As Process = StartPass()
             Assert.That(p.WaitForExit(60000), "CamSapIFace did not close by itself")
         End Using
