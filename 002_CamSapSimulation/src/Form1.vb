@@ -84,6 +84,12 @@ Public Class Form1
                     .Form1_WindowState = Me.WindowState
                     .Form1_Location = Me.Location
                     .Form1_Size = Me.Size
+                    ' A window closed minimized is kept as a normal one at its restored place.
+                    If Me.WindowState = FormWindowState.Minimized Then
+                        .Form1_WindowState = FormWindowState.Normal
+                        .Form1_Location = Me.RestoreBounds.Location
+                        .Form1_Size = Me.RestoreBounds.Size
+                    End If
                 End With
                 Me.UltraDockManager1.SaveAsXML(strDockManagerConfigFile)
                 Me.UltraToolbarsManager1.SaveAsXml(strToolbarsManagerConfigFile, True)
@@ -808,7 +814,7 @@ Public Class Form1
                 End If
             Next
             'KO
-            For Each objRowKO As DataRow In _objDataSet.Tables("NC_KO").Rows
+            For Each objRowKO As DataRow In _objDataSet.Tables("NC_KO").Select()
                 If objRowKO.RowState <> DataRowState.Deleted Then
                     Dim strISTAT As String = objRowKO("ISTAT").ToString
                     Dim strNCSTAT As String = objRowKO("NCSTAT").ToString
@@ -934,6 +940,7 @@ Public Class Form1
                         End If
                 End Select
             Loop
+            objReader.Close()
             Return objHashTable
         Catch ex As Exception
             Throw ex

@@ -65,9 +65,6 @@ Public Module Db
             If e Is Nothing Then Continue For
             If kv.Value Is Nothing Then e.Remove() Else e.Value = kv.Value
         Next
-        ' The programs never close their config reader; an in-process start leaves it to the GC.
-        GC.Collect()
-        GC.WaitForPendingFinalizers()
         x.Save(Path.Combine(BinDir, program & "_config.xml"))
     End Sub
 End Module

@@ -300,6 +300,24 @@ Public Class SimulationTests
     End Sub
 
     <Test>
+    Public Sub Close_Minimized_KeepsANormalWindow()
+        ' Only a window manager minimizes a window.
+        Dim wm As Process = Process.Start(New ProcessStartInfo("openbox") With {.UseShellExecute = False})
+        Try
+            Start()
+            _form.Location = New Point(40, 50)
+            _form.WindowState = FormWindowState.Minimized
+            Pump(1000)
+            Assert.That(_form.WindowState, [Is].EqualTo(FormWindowState.Minimized))
+            _form.Close()
+            Start()
+            Assert.That(_form.WindowState.ToString & " " & _form.Location.ToString, [Is].EqualTo("Normal " & New Point(40, 50).ToString))
+        Finally
+            wm.Kill()
+        End Try
+    End Sub
+
+    <Test>
     Public Sub RowSelector_CommitsAChangedRow_NotTheEmptyAddRow()
         Start()
         Dim v As DataGridView = View(2)
