@@ -529,7 +529,7 @@ Public Class frmMain
         Dim objOracleDataReader As OracleDataReader
         ' The filename is the key, and for sheets that is the MATNR. Two sheets whose filenames
         ' differ only in case would make Add throw.
-        Dim hstCAmSht As New Hashtable(StringComparer.OrdinalIgnoreCase)
+        Dim hstCamSht As New Hashtable(StringComparer.OrdinalIgnoreCase)
         strCmd = "Select Filename, Material, MaterialFormat, MaterialThickness From Data Where Datatype = :pDatatype"
         objOracleCommand = New OracleCommand(strCmd, _objCamConnection)
         objOracleCommand.Parameters.Add(":pDatatype", OracleType.Int32).Value = _enumDatatype.Sht
@@ -541,11 +541,11 @@ Public Class frmMain
             hstSht.Add("MaterialFormat", objOracleDataReader.Item(2).ToString)
             hstSht.Add("MaterialThickness", objOracleDataReader.Item(3).ToString)
             ' Locked sheets are included as well, since the query does not filter on DataArchive.
-            hstCAmSht.Add(objOracleDataReader.Item(0).ToString, hstSht)
+            hstCamSht.Add(objOracleDataReader.Item(0).ToString, hstSht)
         Loop
         objOracleDataReader.Close()
         objOracleCommand.Dispose()
-        Return hstCAmSht
+        Return hstCamSht
     End Function
     '------------------------------------------------------------------------------------------------------------------------------------------------------
     Private Function CamShtAdd(ByVal strFilename As String, _
@@ -749,14 +749,14 @@ Public Class frmMain
         objOracleCommand = New OracleCommand(strCmd, _objCamConnection)
         objOracleDataReader = objOracleCommand.ExecuteReader
         Do While objOracleDataReader.Read
-            Dim hstSht As New Hashtable(StringComparer.OrdinalIgnoreCase)
-            hstSht.Add("Machine", objOracleDataReader.Item(0).ToString)
+            Dim hstMachine As New Hashtable(StringComparer.OrdinalIgnoreCase)
+            hstMachine.Add("Machine", objOracleDataReader.Item(0).ToString)
             ' The job and NC paths pass through PathReplacePlaceholder before they are used for
             ' file operations.
-            hstSht.Add("DirJob", clsCom.PathReplacePlaceholder(objOracleDataReader.Item(1).ToString))
-            hstSht.Add("DirNc", clsCom.PathReplacePlaceholder(objOracleDataReader.Item(2).ToString))
+            hstMachine.Add("DirJob", clsCom.PathReplacePlaceholder(objOracleDataReader.Item(1).ToString))
+            hstMachine.Add("DirNc", clsCom.PathReplacePlaceholder(objOracleDataReader.Item(2).ToString))
             ' Two machines whose names differ only in case would make Add throw.
-            hstCam.Add(objOracleDataReader.Item(0).ToString, hstSht)
+            hstCam.Add(objOracleDataReader.Item(0).ToString, hstMachine)
         Loop
         objOracleDataReader.Close()
         objOracleCommand.Dispose()
@@ -904,7 +904,7 @@ Public Class frmMain
         Dim objOracleDataReader As OracleDataReader
         ' As in CamNcDataGet, at most one NestOrd row per order and part is expected. With no row
         ' the table is empty.
-        Dim hstNcData As New Hashtable(StringComparer.OrdinalIgnoreCase)
+        Dim hstNcOrdData As New Hashtable(StringComparer.OrdinalIgnoreCase)
         strCmd = "Select * From NestOrd Where OrdFilename = :pOrdFilename And OrdPrtFilename = :pOrdPrtFilename"
         objOracleCommand = New OracleCommand(strCmd, _objCamConnection)
         objOracleCommand.Parameters.Add(":pOrdFilename", OracleType.VarChar, 255).Value = strOrdFilename
@@ -912,16 +912,16 @@ Public Class frmMain
         objOracleDataReader = objOracleCommand.ExecuteReader
         Do While objOracleDataReader.Read
             For i As Integer = 0 To objOracleDataReader.FieldCount - 1
-                hstNcData.Add(objOracleDataReader.GetName(i), objOracleDataReader.GetValue(i))
+                hstNcOrdData.Add(objOracleDataReader.GetName(i), objOracleDataReader.GetValue(i))
             Next
         Loop
         objOracleDataReader.Close()
         objOracleCommand.Dispose()
         objOracleCommand.Dispose()
-        Return hstNcData
+        Return hstNcOrdData
     End Function
     '------------------------------------------------------------------------------------------------------------------------------------------------------
-    Private Function CamNstOrgShtGet(ByVal strOrdFilename As String, ByVal strOrdPrtFilename As String) As Hashtable
+    Private Function CamNstOrdShtGet(ByVal strOrdFilename As String, ByVal strOrdPrtFilename As String) As Hashtable
         'DB: NC-PROGRAMME ZU AUFTRAG UND TEIL
         Dim strCmd As String
         Dim objOracleCommand As OracleCommand
@@ -1017,7 +1017,7 @@ Public Class frmMain
         ' The Data, Electrode, Extra and Nest rows of a part commit together or not at all.
         Try
             Dim iRowsAffected As Integer = 0
-            Dim strAUFNR As String
+            Dim strDOKNR As String
             Dim strMATNR As String
             '---------------------------Data - Insert
             Dim strCmd1 As String
@@ -1063,12 +1063,12 @@ Public Class frmMain
                       ")"
             objOracleCommand1 = New OracleCommand(strCmd1, _objCamConnection)
             objOracleCommand1.Transaction = objOracleTransaction
-            ' strAUFNR holds the part's DOKNR here. It becomes the part's Filename, ProgramNumber
-            ' and PartNumber, which is the key CamNcDataGet and NestOrd use for the part.
-            strAUFNR = objDataReaderPo.Item("DOKNR").ToString
+            ' The DOKNR becomes the part's Filename, ProgramNumber and PartNumber, which is the key
+            ' CamNcDataGet and NestOrd use for the part.
+            strDOKNR = objDataReaderPo.Item("DOKNR").ToString
             strMATNR = objDataReaderPo.Item("MATNR").ToString
             With objOracleCommand1.Parameters
-                .Add(":pFilename", OracleType.VarChar, 255).Value = strAUFNR
+                .Add(":pFilename", OracleType.VarChar, 255).Value = strDOKNR
                 .Add(":pDataArchive", OracleType.Int16).Value = _intCamPrtDataArchive
                 .Add(":pAuthor", OracleType.VarChar, 50).Value = objDataReaderKo.Item("ERNAM").ToString
                 .Add(":pCreateDate", OracleType.DateTime).Value = Now()
@@ -1079,13 +1079,13 @@ Public Class frmMain
                 .Add(":pMaterial", OracleType.VarChar, 50).Value = objHtSht(strMATNR).Item("Material")
                 .Add(":pMaterialFormat", OracleType.VarChar, 50).Value = objHtSht(strMATNR).Item("MaterialFormat")
                 .Add(":pMaterialThickness", OracleType.Double).Value = objHtSht(strMATNR).Item("MaterialThickness")
-                .Add(":pProgramNumber", OracleType.VarChar, 255).Value = strAUFNR
+                .Add(":pProgramNumber", OracleType.VarChar, 255).Value = strDOKNR
                 .Add(":pReleased", OracleType.Int16).Value = 0
                 .Add(":pVersion", OracleType.Int16).Value = 0
                 .Add(":pDataType", OracleType.Int16).Value = _enumDatatype.Prt
                 .Add(":pAdresstext", OracleType.VarChar, 255).Value = objDataReaderPo.Item("MODELLART").ToString 'Text 1
                 .Add(":pName", OracleType.VarChar, 100).Value = objDataReaderPo.Item("ZBEZ2").ToString 'Text 2
-                .Add(":pPartNumber", OracleType.VarChar, 50).Value = strAUFNR 'DOKNR
+                .Add(":pPartNumber", OracleType.VarChar, 50).Value = strDOKNR 'DOKNR
                 .Add(":pProjectName", OracleType.VarChar, 255).Value = objDataReaderPo.Item("MAKTX").ToString 'MAKTX
                 .Add(":pProjectNumber", OracleType.VarChar, 255).Value = objDataReaderPo.Item("MATNR").ToString 'MATNR
                 .Add(":pDrawingNumber", OracleType.VarChar, 50).Value = objDataReaderPo.Item("SLTKZ").ToString 'SLTKZ
@@ -1103,7 +1103,7 @@ Public Class frmMain
             objOracleCommand2 = New OracleCommand(strCmd2, _objCamConnection)
             objOracleCommand2.Transaction = objOracleTransaction
             With objOracleCommand2.Parameters
-                .Add(":pFilename", OracleType.VarChar, 255).Value = strAUFNR
+                .Add(":pFilename", OracleType.VarChar, 255).Value = strDOKNR
             End With
             iRowsAffected = objOracleCommand2.ExecuteNonQuery()
             objOracleCommand2.Dispose()
@@ -1122,7 +1122,7 @@ Public Class frmMain
             objOracleCommand3 = New OracleCommand(strCmd3, _objCamConnection)
             objOracleCommand3.Transaction = objOracleTransaction
             With objOracleCommand3.Parameters
-                .Add(":pFilename", OracleType.VarChar, 255).Value = strAUFNR
+                .Add(":pFilename", OracleType.VarChar, 255).Value = strDOKNR
                 ' RSNUM is passed through unconverted, so a NULL arrives as DBNull and is stored
                 ' as NULL.
                 .Add(":pLong01", OracleType.Int32).Value = objDataReaderPo.Item("RSNUM") 'Reservierungsnummer
@@ -1145,7 +1145,7 @@ Public Class frmMain
             objOracleCommand4 = New OracleCommand(strCmd4, _objCamConnection)
             objOracleCommand4.Transaction = objOracleTransaction
             With objOracleCommand4.Parameters
-                .Add(":pFilename", OracleType.VarChar, 255).Value = strAUFNR
+                .Add(":pFilename", OracleType.VarChar, 255).Value = strDOKNR
                 .Add(":pNestStatus", OracleType.Int16).Value = 0
                 ' The rotation comes from the CamPrtNestRotation setting.
                 .Add(":pNestRotation", OracleType.Int16).Value = _intCamPrtNestRotation
@@ -1454,7 +1454,7 @@ Public Class frmMain
 
             Dim hstPoNcData As Hashtable = CamNcDataGet(strPoDOKNR)
             Dim hstNcOrdData As Hashtable = CamNstOrdGet(strAUFNR, strPoDOKNR)
-            Dim hstNcOrdSht As Hashtable = CamNstOrgShtGet(strAUFNR, strPoDOKNR)
+            Dim hstNcOrdSht As Hashtable = CamNstOrdShtGet(strAUFNR, strPoDOKNR)
             ' A missing NestOrd row leaves these lookups at Nothing, and VB converts that to 0.
             ' Such a part therefore falls into the not-started branch.
             Dim iOrdPrtCount As Long = hstNcOrdData("OrdPrtCount")
@@ -1532,7 +1532,7 @@ Public Class frmMain
 
             Dim hstNcOrdShtV As Hashtable
 
-            Dim strNcPoNcstat As String
+            Dim strNcBLNcstat As String
             Dim bolNcBLExists As Boolean
 
             Dim objOracleNcBLCommand As OracleCommand
@@ -1556,12 +1556,12 @@ Public Class frmMain
             intNoOfRecords = objOraclePoCommand.ExecuteNonQuery()
             objOraclePoCommand.Dispose()
             'Unter Berücksichtigung der Rot-Meldung diese auch freigeben.
-            strNcPoNcstat = _enumBlNCSTAT.TRUEC
+            strNcBLNcstat = _enumBlNCSTAT.TRUEC
             ' On NC_BL, only the first newly inserted program of a RÜCK part gets RÜCK; the ones
             ' after it get TRÜC. With three new programs the result is RÜCK, TRÜC, TRÜC. Hashtable
             ' order decides which program comes first.
             If strPoNCSTAT = _enumBlNCSTAT.RUECK Then
-                strNcPoNcstat = _enumBlNCSTAT.RUECK
+                strNcBLNcstat = _enumBlNCSTAT.RUECK
             End If
 
             'In SQL-Statement wird der Verschachtelungs-Stand einer Programmgruppe ausgelesen.
@@ -1598,12 +1598,12 @@ Public Class frmMain
                             .Add(":pVBMENGE", OracleType.Int16).Value = hstNcOrdShtV("PrgPrtSum")
                             .Add(":pZKRIT", OracleType.VarChar, 255).Value = hstNcOrdShtV("PrgFilename")
                             .Add(":pAUSSCHUSS", OracleType.Int16).Value = hstNcOrdShtV("PrgPrtWaste")
-                            .Add(":pNCSTAT", OracleType.VarChar, 4).Value = strNcPoNcstat
+                            .Add(":pNCSTAT", OracleType.VarChar, 4).Value = strNcBLNcstat
                             ' Stepping down after the first insert is what limits RÜCK to a single
                             ' NC_BL row per call. Rows skipped because they already exist do not
                             ' use up the RÜCK.
-                            If strNcPoNcstat = _enumBlNCSTAT.RUECK Then
-                                strNcPoNcstat = _enumBlNCSTAT.TRUEC
+                            If strNcBLNcstat = _enumBlNCSTAT.RUECK Then
+                                strNcBLNcstat = _enumBlNCSTAT.TRUEC
                             End If
                         End With
                         intNoOfRecords = objOracleNcBLCommand.ExecuteNonQuery()
