@@ -82,7 +82,7 @@ Public Class frmMain
     Private _strCamOrdMachine As String = ""
     Private _intCamOrdDataArchive As Integer = 0
     Private _strCamPrtMachine As String = ""
-    Private _intCamPrtNestRotation As String = ""
+    Private _intCamPrtNestRotation As Integer = 0
     Private _intCamPrtDataArchive As Integer = 0
     Private _strSapMandt As String = ""
 
@@ -334,8 +334,7 @@ Public Class frmMain
         Dim strMaterialFormat As String
         Dim strDimension As String
         Dim strSplit() As String
-        Dim dblLaenge As Double
-        Dim dblBreite As Double
+        Dim dblStaerke As Double
         ' CStr(0.1) gives "0.1" or "0,1" depending on the culture, so the second character is the
         ' local decimal separator.
         Dim strDezZeichen As String = CStr(0.1).Substring(1, 1)
@@ -383,10 +382,9 @@ Public Class frmMain
                 ' separator, so the Double conversion reads it under any culture. For example,
                 ' "1000,00x2000,00x1,50" gives the format "1000,00x2000,00" and the thickness 1.5.
                 ' A Datasheet with fewer than three fields throws and ends the run.
-                dblLaenge = (strSplit(2).Replace(",", strDezZeichen)).Replace(".", strDezZeichen)
-                dblBreite = dblLaenge
+                dblStaerke = (strSplit(2).Replace(",", strDezZeichen)).Replace(".", strDezZeichen)
                 'Tafel anlegen
-                CamShtAdd(strSap_MATNR, _strCamShtMachine, strSap_MATKL, strMaterialFormat, dblLaenge)
+                CamShtAdd(strSap_MATNR, _strCamShtMachine, strSap_MATKL, strMaterialFormat, dblStaerke)
             End If
         Loop
         ' Sheets left in hstCamSht are no longer in stock and are locked. Matched sheets were
@@ -893,7 +891,6 @@ Public Class frmMain
         Loop
         objOracleDataReader.Close()
         objOracleCommand.Dispose()
-        objOracleCommand.Dispose()
         Return hstNcData
     End Function
     '------------------------------------------------------------------------------------------------------------------------------------------------------
@@ -916,7 +913,6 @@ Public Class frmMain
             Next
         Loop
         objOracleDataReader.Close()
-        objOracleCommand.Dispose()
         objOracleCommand.Dispose()
         Return hstNcOrdData
     End Function
@@ -954,7 +950,6 @@ Public Class frmMain
             End If
         Loop
         objOracleDataReader.Close()
-        objOracleCommand.Dispose()
         objOracleCommand.Dispose()
         Return hstNcOrdSht
     End Function
