@@ -2,7 +2,7 @@ Imports System.Reflection
 
 Public Class Form1
 
-    Private _strFilePrtXlm As String = ""
+    Private _strFilePrtXml As String = ""
     Private _strDirPrtDxf As String = ""
     Private _strCnnStr As String = ""
     Private _strDirDxf As String = ""
@@ -42,7 +42,7 @@ Public Class Form1
             If (Not objDTPrt Is Nothing) Then
                 ' The parts list is written on every close, including a reset, so it survives
                 ' Ctrl+Alt+F4.
-                objDTPrt.WriteXml(_strFilePrtXlm)
+                objDTPrt.WriteXml(_strFilePrtXml)
             End If
             'Konfigurationen speichern
             Dim strDockManagerConfigFile As String = _strUserCfgDir & "\DM.xml"
@@ -147,7 +147,7 @@ Public Class Form1
             ' A missing key yields Nothing, and its ToString throws. The message box then ends the
             ' load, and the toolbars and grids below stay unset. Only path values go through
             ' PathReplacePlaceholder; CnnStr and SapMandt are used as written.
-            _strFilePrtXlm = clsCom.PathReplacePlaceholder(objHashTable("FilePrtXlm").ToString)
+            _strFilePrtXml = clsCom.PathReplacePlaceholder(objHashTable("FilePrtXlm").ToString)
             _strDirPrtDxf = clsCom.PathReplacePlaceholder(objHashTable("DirPrtDxf").ToString)
             _strCnnStr = objHashTable("CnnStr").ToString
             _strDirDxf = clsCom.PathReplacePlaceholder(objHashTable("DirDxf").ToString)
@@ -210,8 +210,8 @@ Public Class Form1
                 .PrimaryKey = objPrimaryKey
             End With
             'xml visualisieren
-            If (System.IO.File.Exists(_strFilePrtXlm)) Then
-                objDTPrt.ReadXml(_strFilePrtXlm)
+            If (System.IO.File.Exists(_strFilePrtXml)) Then
+                objDTPrt.ReadXml(_strFilePrtXml)
             End If
             'DataGrid1 laden
             With UltraGrid1
@@ -583,23 +583,23 @@ Public Class Form1
     Private Sub DataSave()
         Try
             'UpdateTable PRT und DAT
-            Dim objTablePrt As DataTable
+            Dim objTableUP As DataTable
             ' NC_UPDATE is kept at one row. The first save adds a row holding only Datum. Later
             ' saves delete row 0 and add a new row, carrying Update_Datum over so this program
             ' never changes it. The database therefore sees a delete plus an insert instead of an
             ' update.
-            objTablePrt = _objDataSet.Tables("NC_UPDATE")
+            objTableUP = _objDataSet.Tables("NC_UPDATE")
             ' Zeile hinzufügen
-            If objTablePrt.Rows.Count = 0 Then
-                Dim objRow As DataRow = objTablePrt.NewRow()
+            If objTableUP.Rows.Count = 0 Then
+                Dim objRow As DataRow = objTableUP.NewRow()
                 objRow("Datum") = Now()
-                objTablePrt.Rows.Add(objRow)
+                objTableUP.Rows.Add(objRow)
             Else
-                Dim objRowNew As DataRow = objTablePrt.NewRow()
+                Dim objRowNew As DataRow = objTableUP.NewRow()
                 objRowNew("Datum") = Now()
-                objRowNew("Update_Datum") = objTablePrt.Rows(0)("Update_Datum")
-                objTablePrt.Rows(0).Delete()
-                objTablePrt.Rows.Add(objRowNew)
+                objRowNew("Update_Datum") = objTableUP.Rows(0)("Update_Datum")
+                objTableUP.Rows(0).Delete()
+                objTableUP.Rows.Add(objRowNew)
             End If
             'Datanupdate
             Me.UltraGrid1.UpdateData()
