@@ -11,5 +11,6 @@ out=tests/CamSapTests/bin/Debug/net48
 export XDG_DATA_HOME="$PWD/$out/data"
 # A message box nobody answers would wait for ever. The tests run in the runner's own process: under
 # Mono its separate agent now and then dies on its way out and fails a run whose tests all passed.
-timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tools/nunit3-console.exe" \
+# -noreset: a display that resets whenever its last window closes refuses the next program for a moment.
+timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/nunit.consolerunner/3.16.3/tools/nunit3-console.exe" \
   "$out/CamSapTests.dll" --noheader --inprocess --work="$out" "$@"
